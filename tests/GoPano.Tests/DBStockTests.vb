@@ -55,7 +55,7 @@ Public Class DBStockTests
         Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() stock.GetStockInfo(99))
         stock.DBClose()
 
-        Dim lastLine As String = File.ReadAllLines(log).Single
-        Assert.EndsWith(vbTab & "Err" & vbTab & ex.Message & vbTab & ex.GetType.FullName, lastLine)
+        Dim line As String = File.ReadAllLines(log).Single
+        Assert.EndsWith(vbTab & "Err" & vbTab & ex.Message & vbTab & ex.GetType.FullName, line)
     End Sub
 End Class
