@@ -17,7 +17,8 @@ Public Class DBImage
     End Sub
 
     ''' <summary>
-    ''' Returns prefilled defaults with AddFlag True when the property has no 種類=5 row.
+    ''' Returns the stored 種類=5 row with AddFlag False, or prefilled defaults with AddFlag True
+    ''' when the property has none.
     ''' </summary>
     Public Function GetImageInfo(ByVal stockNumber As Long) As MstImageInfo
         Dim sql As New StringBuilder
@@ -38,6 +39,14 @@ Public Class DBImage
                 imageInfo.Comment = ""          'とりあえず
                 imageInfo.SimpleComment = ""    'とりあえず
                 imageInfo.AddFlag = True
+            Else
+                imageInfo.StockNumber = stockNumber
+                imageInfo.SortNumber = MyBase.GetIntegerField("表示順")
+                imageInfo.ImageType = MyBase.GetIntegerField("種類")
+                imageInfo.WebState = MyBase.GetIntegerField("公開")
+                imageInfo.MemberState = MyBase.GetIntegerField("画像公開")
+                imageInfo.Comment = MyBase.GetStringField("コメント")
+                imageInfo.SimpleComment = MyBase.GetStringField("簡易コメント")
             End If
 
             Return imageInfo

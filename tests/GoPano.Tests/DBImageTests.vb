@@ -21,15 +21,18 @@ Public Class DBImageTests
     End Function
 
     <Fact>
-    Public Sub GetImageInfo_PrefillsANewRecordOnlyWhenNoneIsStored()
+    Public Sub GetImageInfo_PrefillsANewRecordOrReadsTheStoredOne()
         Dim image As New DBImage
         Dim info As MstImageInfo = image.GetImageInfo(10)
         Assert.Equal(New Object() {10L, 1, 5, 1, 0, "", ""},
                      New Object() {info.StockNumber, info.SortNumber, info.ImageType, info.WebState, info.MemberState, info.Comment, info.SimpleComment})
         Assert.True(info.AddFlag)
 
-        AddStoredImage(5, 0)
-        Assert.False(image.GetImageInfo(10).AddFlag)
+        db.Run("INSERT INTO 画像マスタ (物件番号, 種類, 表示順, 公開, 画像公開, コメント, 簡易コメント) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", 10, 5, 2, 0, 1, "動画", "簡易")
+        info = image.GetImageInfo(10)
+        Assert.Equal(New Object() {10L, 2, 5, 0, 1, "動画", "簡易"},
+                     New Object() {info.StockNumber, info.SortNumber, info.ImageType, info.WebState, info.MemberState, info.Comment, info.SimpleComment})
+        Assert.False(info.AddFlag)
         image.DBClose()
     End Sub
 
