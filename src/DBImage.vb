@@ -143,7 +143,7 @@ Public Class DBImage
     Private Function UpdateStockImageFields(ByVal stockNumber As Long, ByVal isDelete As Boolean) As Boolean
         Dim sql As New StringBuilder
         Dim imgCode As String = GetImageCode(stockNumber, isDelete)
-        Dim imgPubliecCode As Integer = GetImagePublicCode(stockNumber, isDelete)
+        Dim imgPublicCode As Integer = GetImagePublicCode(stockNumber, isDelete)
 
         ' Must select the same table as GetImageCode, or the code read from one table is
         ' written to the other.
@@ -151,14 +151,14 @@ Public Class DBImage
             sql.AppendLine("UPDATE B_取扱物件 ")
             sql.AppendLine("SET")
             sql.AppendLine("  画像有無コード = '" & imgCode & "',  ")
-            sql.AppendLine("  画像公開方式 = " & imgPubliecCode & "")
+            sql.AppendLine("  画像公開方式 = " & imgPublicCode & "")
             sql.AppendLine("WHERE")
             sql.AppendLine("  物件番号 =" & stockNumber)
         Else
             sql.AppendLine("UPDATE B_不要物件 ")
             sql.AppendLine("SET")
             sql.AppendLine("  画像有無コード = '" & imgCode & "',  ")
-            sql.AppendLine("  画像公開方式 = " & imgPubliecCode & "")
+            sql.AppendLine("  画像公開方式 = " & imgPublicCode & "")
             sql.AppendLine("WHERE")
             sql.AppendLine("  物件番号 =" & stockNumber)
         End If
